@@ -34,8 +34,8 @@ Module Host
     End Sub
 
     Private Sub Run(name As String)
-        Dim method As MethodInfo = Nothing
         If name = "" Then Return
+        Dim method As MethodInfo = Nothing
         If Not commands.TryGetValue(name, method) Then
             Console.WriteLine($"Unknown command ""{name}"".")
             Return
